@@ -79,18 +79,19 @@ Public Class Form1
         Next
     End Sub
     Private Sub CheckForUpdate()
-        Dim versionUrl As String = "http://updates.example/stockx/version.txt"
+        Dim versionUrl As String = "https://updates.example/stockx/version.txt"
         Dim currentVersion As String = "1.0.0.8"
         Dim latestVersion As String = ""
 
 
-        Dim webClient As New WebClient()
-        Try
-            latestVersion = webClient.DownloadString(versionUrl).Trim()
-        Catch ex As Exception
-            MessageBox.Show("Hiba történt a verzió ellenőrzése során. Ellenőrizd a kapcsolatot.")
-            Return
-        End Try
+        Using webClient As New WebClient()
+            Try
+                latestVersion = webClient.DownloadString(versionUrl).Trim()
+            Catch ex As Exception
+                MessageBox.Show("Hiba történt a verzió ellenőrzése során. Ellenőrizd a kapcsolatot.")
+                Return
+            End Try
+        End Using
 
 
         If CompareVersions(currentVersion, latestVersion) Then
@@ -120,15 +121,21 @@ Public Class Form1
 
     Private Sub DownloadAndUpdate(ByVal latestVersion As String)
         'CheckForUpdate extrás verzió ellenőrzés miatt
-        Dim updateUrl As String = "http://updates.example/stockx/stockx.exe"
+        Dim updateUrl As String = "https://updates.example/stockx/stockx.exe"
 
 
-        Dim webClient As New WebClient()
-        Dim updateFilePath As String = "c:\stockx\stockx_" & latestVersion & ".exe"
-        webClient.DownloadFile(updateUrl, updateFilePath)
+        Using webClient As New WebClient()
+            Dim updateFilePath As String = "c:\stockx\stockx_" & latestVersion & ".exe"
+            Try
+                webClient.DownloadFile(updateUrl, updateFilePath)
+            Catch ex As Exception
+                MessageBox.Show("Hiba történt a frissítés letöltése során. Ellenőrizd a kapcsolatot.")
+                Return
+            End Try
 
 
-        Process.Start(updateFilePath)
-        Application.Exit()
+            Process.Start(updateFilePath)
+            Application.Exit()
+        End Using
     End Sub
 End Class

@@ -1,7 +1,8 @@
-' Stand-in for the StockX update server (http://updates.example/stockx/), which can't be had here.
-' It listens on 127.0.0.1 only and answers a GET for .../version.txt or .../stockx.exe with the file
-' of that name from the folder it serves (404 where there is none), whatever host the request line
-' names, so that http_proxy pointed at it serves the program's fixed address.
+' Stand-in for the StockX update server (https://updates.example/stockx/), which can't be had here.
+' It listens on 127.0.0.1 only, takes a proxy's CONNECT for any host, and answers over TLS, with the
+' key and certificate for updates.example in updates.pfx (made for this stand-in alone), a GET for
+' .../version.txt or .../stockx.exe with the file of that name from the folder it serves (404 where
+' there is none, or without TLS), so that http_proxy pointed at it serves the program's fixed address.
 ' Usage: mono UpdateServer.exe <port> [folder, stubs/updates by default]
 Public Class UpdateServer
     Private ReadOnly folder As String
@@ -33,17 +34,27 @@ Public Class UpdateServer
         Loop
     End Sub
 
-    Private Sub Answer(stream As NetworkStream)
+    Private Sub Answer(stream As Stream)
         Dim reader As New StreamReader(stream, Encoding.ASCII)
         Dim requestLine() As String = reader.ReadLine().Split(" "c)
         Do While reader.ReadLine() <> ""
         Loop
 
+        If requestLine(0) = "CONNECT" Then
+            Dim established() As Byte = Encoding.ASCII.GetBytes("HTTP/1.1 200 Connection established" & vbCrLf & vbCrLf)
+            stream.Write(established, 0, established.Length)
+            Using tls As New SslStream(stream)
+                tls.AuthenticateAsServer(New X509Certificate2(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "updates.pfx")))
+                Answer(tls)
+            End Using
+            Return
+        End If
+
         Dim url As String = requestLine(1)
         Dim filePath As String = Path.Combine(folder, url.Substring(url.LastIndexOf("/"c) + 1))
         Dim status As String = "404 Not Found"
         Dim body() As Byte = {}
-        If requestLine(0) = "GET" AndAlso File.Exists(filePath) Then
+        If requestLine(0) = "GET" AndAlso TypeOf stream Is SslStream AndAlso File.Exists(filePath) Then
             status = "200 OK"
             body = File.ReadAllBytes(filePath)
         End If

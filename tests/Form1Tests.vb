@@ -12,6 +12,9 @@ Public Class Form1Tests
     ' message loops of other threads too.
     Shared Sub New()
         AddHandler Application.ThreadException, Sub(sender, e) errors.Add(e.Exception)
+        ' Trusts the stand-in's certificate, as README's cert-sync does for a user.
+        Dim standIn As New Security.Cryptography.X509Certificates.X509Certificate2(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "updates.pfx"))
+        ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, sslErrors) certificate.GetCertHashString() = standIn.Thumbprint
     End Sub
 
     Public Sub New()
@@ -134,6 +137,18 @@ Public Class Form1Tests
         ShowForm1().Dispose()
         Assert.Single(messages)
         Assert.Equal("first build", File.ReadAllText("c:\stockx\stockx_1.0.0.10.exe"))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateCheckSaysSoWhenTheDownloadFailsAndGoesOn()
+        MakeShop("bolt1", "Alma", "100", "5")
+        File.WriteAllText(Path.Combine(served, "version.txt"), "1.0.0.10")
+
+        Using form As Form1 = ShowForm1()
+            Assert.Equal({"Frissítés elérhető!", "Hiba történt a frissítés letöltése során. Ellenőrizd a kapcsolatot."}, messages)
+            Assert.Equal(1, Rows(form).Count)
+        End Using
+        Assert.Empty(Directory.GetFiles("."))
     End Sub
 
     <Fact>
