@@ -7,11 +7,11 @@ Public Class Form1
         Me.CenterToScreen()
         CheckForUpdate()
         terdta()
-        form2.visible = True
+        Form2.Visible = True
     End Sub
 
     Public Sub terdta()
-        dataGridView1.Rows.Clear()
+        DataGridView1.Rows.Clear()
         If Directory.Exists(rootFolderPath) Then
             Dim folders() As String = Directory.GetDirectories(rootFolderPath)
             Dim requiredFiles() As String = {"name.cx", "ar.cx", "kes.cx"}
@@ -37,15 +37,15 @@ Public Class Form1
 
                     If productNames.Length = prices.Length AndAlso productNames.Length = stocks.Length Then
                         'Oszlopok létrehozása, ha még nem léteznek
-                        If dataGridView1.Columns.Count = 0 Then
-                            dataGridView1.Columns.Add("ProductName", "Termék neve")
-                            dataGridView1.Columns.Add("Price", "Ár")
-                            dataGridView1.Columns.Add("Stock", "Készlet")
+                        If DataGridView1.Columns.Count = 0 Then
+                            DataGridView1.Columns.Add("ProductName", "Termék neve")
+                            DataGridView1.Columns.Add("Price", "Ár")
+                            DataGridView1.Columns.Add("Stock", "Készlet")
                         End If
 
 
                         For i As Integer = 0 To productNames.Length - 1
-                            dataGridView1.Rows.Add(productNames(i), prices(i), stocks(i))
+                            DataGridView1.Rows.Add(productNames(i), prices(i), stocks(i))
                         Next
                     Else
                     End If
@@ -63,7 +63,7 @@ Public Class Form1
     Private Sub TextBox1_TextChanged(sender As Object, e As EventArgs) Handles TextBox1.TextChanged
         Dim searchText As String = TextBox1.Text.ToLower()
 
-        For Each row As DataGridViewRow In dataGridView1.Rows
+        For Each row As DataGridViewRow In DataGridView1.Rows
             If row.IsNewRow Then Continue For
 
             Dim isMatch As Boolean = False
