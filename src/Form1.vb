@@ -6,11 +6,11 @@ Public Class Form1
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.CenterToScreen()
         CheckForUpdate()
-        terdta()
+        LoadShopData()
         Form2.Visible = True
     End Sub
 
-    Public Sub terdta()
+    Public Sub LoadShopData()
         DataGridView1.Rows.Clear()
         If Directory.Exists(rootFolderPath) Then
             Dim folders() As String = Directory.GetDirectories(rootFolderPath)
